@@ -1,0 +1,19 @@
+Imports System.ComponentModel
+Imports System.Configuration.Install
+
+Public Class ProjectInstaller
+
+  ''' <summary>
+  ''' InitializeComponent sets the LocalService account and registers both installers.
+  ''' </summary>
+  Public Sub New()
+    MyBase.New()
+
+    'This call is required by the Component Designer.
+    InitializeComponent()
+
+    'Add initialization code after the call to InitializeComponent
+
+  End Sub
+
+End Class

@@ -1,0 +1,36 @@
+Namespace Syslog
+Public Enum Facility As Integer
+    Kernel = 0
+    User = 1
+    Mail = 2
+    Daemon = 3
+    Auth = 4
+    Syslog = 5
+    Lpr = 6
+    News = 7
+    UUCP = 8
+    Cron = 9
+    Local0 = 10
+    Local1 = 11
+    Local2 = 12
+    Local3 = 13
+    Local4 = 14
+    Local5 = 15
+    Local6 = 16
+    Local7 = 17
+End Enum
+
+''' <summary>
+''' Level fills the low three bits of the PRI, so values must stay within 0-7.
+''' </summary>
+Public Enum Level As Integer
+    Emergency = 0
+    Alert = 1
+    Critical = 2
+    [Error] = 3
+    Warning = 4
+    Notice = 5
+    Information = 6
+    Debug = 7
+End Enum
+End Namespace
