@@ -112,7 +112,8 @@ Public Module Helpers
     ''' <summary>
     ''' Installs, commits and uninstalls the program's installers as Mono's installutil does, and
     ''' returns the names of the services that they hold a ServiceInstaller for. Mono's
-    ''' AssemblyInstaller loads no installers, and its ServiceInstaller has nothing to register with.
+    ''' AssemblyInstaller loads no installers, and Mono's Installer.Install runs none of the
+    ''' installers it holds, so on Mono no ServiceInstaller runs.
     ''' </summary>
     Public Function InstallAndUninstall(ByVal program As Assembly) As String()
         Dim services As New List(Of String)
