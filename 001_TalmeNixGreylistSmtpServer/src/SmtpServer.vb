@@ -62,9 +62,10 @@ Public Class SmtpServer
           Server1.Listen(My.Settings.ListenIP, My.Settings.ListenPort)
         End If
       Catch ex As Exception
-        ' A failed Listen is only logged, and OnStart still returns normally.
+        ' A failed Listen is logged and rethrown, so the service fails to start.
         Server1.Abort()
         Logger(ex)
+        Throw
       End Try
     End If
   End Sub

@@ -10,12 +10,12 @@ Public Class SyslogTraceListener
   Private syslogPort As Integer = 514
 
   ''' <summary>
-  ''' Binds to the first address resolved for this host, with port 0 so the OS picks the port.
-  ''' Connect fixes the remote end, so Send needs no endpoint.
+  ''' Binds to any local address of the family of the syslog host's first address, with port 0
+  ''' so the OS picks the address and port. Connect fixes the remote end, so Send needs no endpoint.
   ''' </summary>
   Public Sub New(ByVal host As String)
-    Dim e As IPHostEntry = Dns.GetHostEntry(Dns.GetHostName())
-    Dim localIp As IPAddress = e.AddressList(0)
+    Dim remoteIp As IPAddress = Dns.GetHostAddresses(host)(0)
+    Dim localIp As IPAddress = If(remoteIp.AddressFamily = AddressFamily.InterNetworkV6, IPAddress.IPv6Any, IPAddress.Any)
     Dim localEndPoint As IPEndPoint = New IPEndPoint(localIp, 0)
     c = New UdpClient(localEndPoint)
     c.Connect(host, syslogPort)

@@ -44,7 +44,7 @@ Public Class SmtpServer
         'SmtpServer
         '
         Me.CanShutdown = True
-        Me.ServiceName = "GreylistSmtpServer"
+        Me.ServiceName = "SmallSMTP"
 
     End Sub
 
@@ -141,10 +141,10 @@ Public Class SmtpServer
                 Server1.Listen(My.Settings.ListenIP, My.Settings.ListenPort)
             End If
         Catch x As Exception
-            ' On failure the error is only logged and OnStart still returns normally, so the
-            ' service runs without a listener.
+            ' On failure the error is logged and rethrown, so the service fails to start.
             Server1.Abort()
             Utility.LogEntry("-", x.Message.ToString)
+            Throw
         End Try
 
     End Sub

@@ -75,6 +75,20 @@ Public Class GreylistSmtpServerTests
   End Sub
 
   <Fact>
+  Public Sub Syslog_ReachesAnIPv6HostFromAnIPv4Host()
+    Using receiver As New UdpClient(New IPEndPoint(IPAddress.IPv6Loopback, 514))
+      receiver.Client.ReceiveTimeout = 5000
+      Dim listener As New SyslogTraceListener("::1")
+      Try
+        listener.WriteLine("hello")
+        Assert.EndsWith("] hello", Text.Encoding.ASCII.GetString(receiver.Receive(Nothing)))
+      Finally
+        listener.Close()
+      End Try
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub Install_HoldsTheServiceInstaller()
     Assert.Equal({"GreyListSmtpServer"}, InstallAndUninstall(GetType(SmtpServer).Assembly))
   End Sub
@@ -102,11 +116,11 @@ Public Class GreylistSmtpServerTests
   End Sub
 
   <Fact>
-  Public Sub PortTaken_StartReturnsWithoutListening()
+  Public Sub PortTaken_StartFails()
     Dim other As New TcpListener(IPAddress.Any, port)
     other.Start()
     Try
-      service.Start()
+      Assert.Throws(Of SocketException)(AddressOf service.Start)
       Assert.False(service.Server1.Active)
     Finally
       other.Stop()

@@ -137,11 +137,11 @@ Public Class SmallSmtpServerTests
     End Sub
 
     <Fact>
-    Public Sub PortTaken_StartReturnsWithoutListening()
+    Public Sub PortTaken_StartFails()
         Dim other As New TcpListener(IPAddress.Any, port)
         other.Start()
         Try
-            service.Start()
+            Assert.Throws(Of SocketException)(AddressOf service.Start)
             Assert.False(service.Server1.Active)
         Finally
             other.Stop()

@@ -159,7 +159,7 @@ Namespace My
     ''' Custom DateTime format where hh is the 12-hour hour (01-12) with no AM/PM marker, so 14:05
     ''' gives 02 in the name.
     ''' </summary>
-    <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("yyyyMMddhh")> _
+    <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("yyyyMMddHH")> _
     Public Property Format_SessionLogFilename() As String
       Get
         Return CType(Me("Format_SessionLogFilename"), String)

@@ -106,7 +106,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("yyyyMMddhh")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("yyyyMMddHH")>  _
         Public Property Format_SessionLogFilename() As String
             Get
                 Return CType(Me("Format_SessionLogFilename"),String)

@@ -12,9 +12,9 @@ Public Class SyslogTraceListener
     Public Sub New(ByVal host As String)
         Console.WriteLine("SyslogTraceListener Started: " & host)
         Dim ipAddress As IPAddress
-        ' Binds to the first address resolved for this host. Port 0 lets the system pick the local
-        ' port.
-        ipAddress = CType(Dns.Resolve(Dns.GetHostName).AddressList(0), IPAddress)
+        ' Binds to any local address of the family of the syslog host's first address. Port 0
+        ' lets the system pick the local port.
+        ipAddress = If(Dns.GetHostAddresses(host)(0).AddressFamily = AddressFamily.InterNetworkV6, IPAddress.IPv6Any, IPAddress.Any)
         Dim ipEndPoint As IPEndPoint = New IPEndPoint(ipAddress, 0)
 
         c = New UdpClient(ipEndPoint)
