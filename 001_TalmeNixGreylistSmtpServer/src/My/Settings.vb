@@ -156,8 +156,7 @@ Namespace My
     End Property
 
     ''' <summary>
-    ''' Custom DateTime format where hh is the 12-hour hour (01-12) with no AM/PM marker, so 14:05
-    ''' gives 02 in the name.
+    ''' Custom DateTime format where HH is the 24-hour hour (00-23), so 14:05 gives 14 in the name.
     ''' </summary>
     <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("yyyyMMddHH")> _
     Public Property Format_SessionLogFilename() As String
@@ -170,8 +169,7 @@ Namespace My
     End Property
 
     ''' <summary>
-    ''' Uses the same 12-hour hh as the file name format, so a stamp taken at 14:05:09 reads
-    ''' 02:05:09.
+    ''' hh is the 12-hour hour with no AM/PM marker, so a stamp taken at 14:05:09 reads 02:05:09.
     ''' </summary>
     <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("hh:mm:ss")> _
     Public Property Format_SessionDatestamp() As String
