@@ -4,11 +4,9 @@ Namespace TraceListeners
 Public Class SyslogTraceListener
     Inherits System.Diagnostics.TraceListener
 
-    ' Fields
     Private c As UdpClient
     Private syslogPort As Integer = 514
 
-    ' Methods
     Public Sub New(ByVal host As String)
         Console.WriteLine("SyslogTraceListener Started: " & host)
         Dim ipAddress As IPAddress
