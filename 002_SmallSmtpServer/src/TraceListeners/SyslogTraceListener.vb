@@ -9,13 +9,13 @@ Public Class SyslogTraceListener
 
     Public Sub New(ByVal host As String)
         Console.WriteLine("SyslogTraceListener Started: " & host)
-        Dim ipAddress As IPAddress
+        Dim localAddress As IPAddress
         ' Binds to any local address of the family of the syslog host's first address. Port 0
         ' lets the system pick the local port.
-        ipAddress = If(Dns.GetHostAddresses(host)(0).AddressFamily = AddressFamily.InterNetworkV6, IPAddress.IPv6Any, IPAddress.Any)
-        Dim ipEndPoint As IPEndPoint = New IPEndPoint(ipAddress, 0)
+        localAddress = If(Dns.GetHostAddresses(host)(0).AddressFamily = AddressFamily.InterNetworkV6, IPAddress.IPv6Any, IPAddress.Any)
+        Dim localEndPoint As IPEndPoint = New IPEndPoint(localAddress, 0)
 
-        c = New UdpClient(ipEndPoint)
+        c = New UdpClient(localEndPoint)
         ' Connect fixes the remote end, so Send can be called without an endpoint.
         c.Connect(host, syslogPort)
     End Sub
