@@ -101,7 +101,7 @@ Public Class SmtpServer
       Dim c As New Connection(e.Tcp)
       c.Execute()
     Catch ex As Exception
-      Logger("Error [" & client & "]: " & ex.Message.ToString)
+      Logger("Error [" & client & "]: " & ex.Message)
     Finally
       ' Runs once Execute returns or throws.
       Logger("Client [" & client & "] has disconnected")

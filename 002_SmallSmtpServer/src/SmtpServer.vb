@@ -143,7 +143,7 @@ Public Class SmtpServer
         Catch x As Exception
             ' On failure the error is logged and rethrown, so the service fails to start.
             Server1.Abort()
-            Utility.LogEntry("-", x.Message.ToString)
+            Utility.LogEntry("-", x.Message)
             Throw
         End Try
 
@@ -202,7 +202,7 @@ Public Class SmtpServer
                 .Execute()
             End With
         Catch x As Exception
-            Utility.LogEntry(IP, x.Message.ToString)
+            Utility.LogEntry(IP, x.Message)
         Finally
             Utility.LogEntry(IP, "Disconnected.")
         End Try

@@ -28,7 +28,7 @@ Public Class SyslogTraceListener
     Public Overrides Sub Write(ByVal message As String)
         Try
             ' PRI is facility * 8 + level. User (1) << 3 = 8, plus Information (6), gives <14>.
-            Dim output As String = String.Format("<{0}> [{1}] {2}", CInt(Syslog.Facility.User << 3) + CInt(Syslog.Level.Information), My.Application.Info.AssemblyName, message)
+            Dim output As String = String.Format("<{0}> [{1}] {2}", (Syslog.Facility.User << 3) + Syslog.Level.Information, My.Application.Info.AssemblyName, message)
             Dim sendBytes() As System.Byte = ASCIIEncoding.ASCII.GetBytes(output)
             c.Send(sendBytes, sendBytes.Length)
         Catch ex As Exception
