@@ -39,8 +39,8 @@ Public Class SmtpServer
     If My.Settings.ServerName.Length = 0 Then
       My.Settings.ServerName = My.Computer.Name
     End If
-    ' For an Integer, comparing with Nothing means comparing with 0, so a port of 0 becomes 25.
-    If My.Settings.ListenPort = Nothing Then
+    ' A port of 0 becomes 25.
+    If My.Settings.ListenPort = 0 Then
       My.Settings.ListenPort = 25
     End If
     If My.Settings.Path_SessionLog.Length = 0 Then
@@ -55,8 +55,8 @@ Public Class SmtpServer
       Server1.Close()
     Else
       Try
-        ' Length = Nothing means Length = 0, so an empty ListenIP picks the port-only overload.
-        If My.Settings.ListenIP.Length = Nothing Then
+        ' An empty ListenIP picks the port-only overload.
+        If My.Settings.ListenIP.Length = 0 Then
           Server1.Listen(My.Settings.ListenPort)
         Else
           Server1.Listen(My.Settings.ListenIP, My.Settings.ListenPort)
